@@ -12,10 +12,10 @@ Public Class FFParameterCollection
     ''' A duplicate key throws from the underlying Collection.
     ''' </summary>
     Public Function Add(ByVal key As String, ByVal value As FFParameter) As FFParameter
-        MyBase.Add(key, value)
+        Return MyBase.Add(key, value)
     End Function
     Public Function Add(ByVal value As FFParameter) As FFParameter
-        MyBase.Add(value)
+        Return MyBase.Add(value)
     End Function
 #End Region
 
