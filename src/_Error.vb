@@ -271,6 +271,29 @@ Public Class _Error
 
         If m_isDBLoggingOn = False Then Exit Sub
 
+        Try
+            Dim params As New FFParameterCollection()
+            Dim iReturnValue As Int32
+
+            ' The same fields as WriteToFile; those an exception lacks are stored as NULL.
+            If TypeOf (ex) Is FFException Then
+                Dim eCast As FFException = DirectCast(ex, FFException)
+                params.Add("@ErrorCode", New FFParameter("@ErrorCode", eCast.ErrorCode))
+                params.Add("@ForeignMessage", New FFParameter("@ForeignMessage", eCast.AlternateMessage))
+                params.Add("@ErrorNumber", New FFParameter("@ErrorNumber", eCast.ErrorNumber))
+            Else
+                params.Add("@ErrorCode", New FFParameter("@ErrorCode", DBNull.Value))
+                params.Add("@ForeignMessage", New FFParameter("@ForeignMessage", DBNull.Value))
+                params.Add("@ErrorNumber", New FFParameter("@ErrorNumber", DBNull.Value))
+            End If
+            params.Add("@Message", New FFParameter("@Message", ex.Message))
+            params.Add("@StackTrace", New FFParameter("@StackTrace", ex.StackTrace))
+
+            m_db.ExecuteSPWithResults("objUTLInsertfsErrorLog", params, iReturnValue, CommandBehavior.Default)
+
+        Catch ex2 As Exception
+            'Eat it.. there is no sense in throwing exception here.
+        End Try
     End Sub
 
     ''' <summary>

@@ -158,6 +158,24 @@ Public Class ErrorTests
     End Sub
 
     <Fact>
+    Public Sub ErrorIsWrittenToTheLogTableOnlyWhileDBLoggingIsOn()
+        Dim db As New DatabaseWrapper(ConnectionString)
+        Dim before As Integer = db.GetTable("fsErrorLog", "ErrorNumber = 4242", "*").Rows.Count
+        m_Error.ThrowFFCustomError(1002, 4242)
+        m_Error.EnableDBLogging = True
+        m_Error.WriteToDB(m_Custom)
+        Dim rows As DataTable = db.GetTable("fsErrorLog", "ErrorNumber = 4242", "ErrorCode, Message, ForeignMessage")
+        Assert.Equal(before + 1, rows.Rows.Count)
+        Assert.Equal(1002, rows.Rows(before)("ErrorCode"))
+        Assert.Equal("Order is closed", rows.Rows(before)("Message"))
+        Assert.Equal("La commande est close", rows.Rows(before)("ForeignMessage"))
+
+        m_Error.EnableDBLogging = False
+        m_Error.WriteToDB(m_Custom)
+        Assert.Equal(before + 1, db.GetTable("fsErrorLog", "ErrorNumber = 4242", "*").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub WrapperRunsProceduresAndReadsTables()
         Dim db As New DatabaseWrapper(ConnectionString)
         Dim params As New FFParameterCollection()
