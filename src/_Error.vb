@@ -239,8 +239,10 @@ Public Class _Error
             Dim info As New FileInfo(Environment.CurrentDirectory & "\" & filename)
             If info.Exists Then
                 If info.Length > FIVEMB Then
-                    ' Only one archive is kept, and an older one is replaced.
+                    ' Only one archive is kept, and an older one is replaced. It kept the read-only
+                    ' attribute of the log it was moved from, which File.Delete refuses on Windows.
                     If File.Exists(Environment.CurrentDirectory & "\" & filename + ".Archive") Then
+                        File.SetAttributes(Environment.CurrentDirectory & "\" & filename + ".Archive", FileAttributes.Normal)
                         File.Delete(Environment.CurrentDirectory & "\" & filename + ".Archive")
                     End If
                     info.MoveTo(Environment.CurrentDirectory & "\" & filename + ".Archive")
