@@ -79,7 +79,10 @@ Public Class _Error
             End If
 
         Catch ex As Exception
-            'Eat it.. there is no sense in throwing exception here.
+            ' A partial cache would report defined codes as undefined, so it is dropped and loaded
+            ' again on the next lookup. The caller gets the cause.
+            m_ErrorCodes = Nothing
+            Throw
         End Try
     End Sub
 
@@ -352,7 +355,7 @@ Public Class _Error
 #Region "Private Methods"
     Private Function GetEnglishErrorMsg(ByVal errorCode As Int32) As String
         Dim dr As DataRow
-        ' Loads the cache on first use. If loading fails, m_ErrorCodes stays Nothing.
+        ' Loads the cache on first use. If loading fails, its exception reaches ThrowFFCustomError.
         If m_ErrorCodes Is Nothing Then CacheErrors()
         ' The table holds 'Error' rows, and DataTable filters ignore case unless CaseSensitive is
         ' set. Only the first matching row is used.
@@ -374,7 +377,7 @@ Public Class _Error
         Next
 
         Return "Undefined error code." & errorCode.ToString & vbCrLf & _
-               "Check if Error code is populated in fsLanguage for the current language setting(" & errorCode.ToString & ")"
+               "Check if Error code is populated in fsLanguage for the current language setting(" & m_CurrentLanguage & ")"
     End Function
 
     Private Function StripNull(ByVal content As Object, _
