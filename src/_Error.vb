@@ -193,17 +193,17 @@ Public Class _Error
         ' Example: a length of 1000 gives "1000", then 1000 + 4 + 4 = 1008, which becomes "wyyi".
         ' The line written is "####wyyi" followed by two CRLFs.
         Dim length As String = fs.Length.ToString
-        Dim dummy As Object
+        Dim checkSum As Object
         ' Needs Option Strict Off, because the integer sum is stored back into a String.
         length = CInt(length) + length.Length + 4
         For i As Integer = 0 To length.Length - 1
-            ' dummy starts as Nothing, and the first concatenation treats it as "".
-            dummy += ReplaceNumberByCharacter(length.Chars(i))
+            ' checkSum starts as Nothing, and the first concatenation treats it as "".
+            checkSum += ReplaceNumberByCharacter(length.Chars(i))
         Next
-        dummy = "####" + dummy
-        dummy = dummy + vbCrLf + vbCrLf
+        checkSum = "####" + checkSum
+        checkSum = checkSum + vbCrLf + vbCrLf
 
-        Return CStr(dummy)
+        Return CStr(checkSum)
     End Function
     ''' <summary>
     ''' Replaces a number with corresponding character
