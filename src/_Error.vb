@@ -319,8 +319,8 @@ Public Class _Error
         ' A handler of FFCustomError may throw an FFException. The flag lets that exception reach
         ' the caller. Any other failure, including a failed message lookup, is raised as
         ' FFRunTimeError and not thrown.
-        Dim custEx As New FFException
-        Dim flgCustomerErrorIsThrown As Boolean
+        Dim custEx As FFException
+        Dim flgCustomErrorIsThrown As Boolean
         Try
             ' An empty message is replaced by the English text for errorCode.
             If message = "" Then message = GetEnglishErrorMsg(errorCode)
@@ -339,12 +339,12 @@ Public Class _Error
             Try
                 RaiseEvent FFCustomError(custEx)
             Catch ex As FFException
-                flgCustomerErrorIsThrown = True
+                flgCustomErrorIsThrown = True
                 Throw ex
             End Try
         Catch ex2 As Exception
-            If flgCustomerErrorIsThrown Then
-                Throw DirectCast(ex2, FFException)
+            If flgCustomErrorIsThrown Then
+                Throw ex2
             Else
                 RaiseEvent FFRunTimeError(ex2)
             End If
